@@ -196,7 +196,7 @@ Public Class Main
                 ' second arg, server, port 1433, database, user, password. It is started without
                 ' waiting.
                 System.Diagnostics.Process.Start(myPath, """" & ages(0) & "|" & ages(1) & "|" & SERVERIP.Text & "|1433|" &
-                                                 DataName.Text & "|" & Username.Text & "|" & Password.Text)
+                                                 DataName.Text & "|" & Username.Text & "|" & Password.Text & """")
             End If
             ' No matching database means a full create followed by upgrades. An existing one only
             ' gets upgrades.
@@ -441,7 +441,7 @@ Public Class Main
             Dim myPath = myDir & "\path.exe"
             If ages.Count >= 2 AndAlso System.IO.File.Exists(myPath) Then
                 System.Diagnostics.Process.Start(myPath, """" & ages(0) & "|" & ages(1) & "|" & SERVERIP.Text & "|5432|" &
-                                             DataName.Text & "|" & Username.Text & "|" & Password.Text)
+                                             DataName.Text & "|" & Username.Text & "|" & Password.Text & """")
             End If
             System.Threading.Thread.Sleep(2000)
             '执行建表等语句

@@ -13,13 +13,15 @@ namespace ___zalroto
         [DebuggerBrowsable(DebuggerBrowsableState.Never)]
         private int statusCode;
 
+        public int StatusCode => statusCode;
+
         /// <summary>
         /// Wraps a non-zero status returned by the native licensing library so callers can tell
         /// failures apart by code.
         /// </summary>
         public LicenseException(int status)
         {
-            fLo = status;
+            statusCode = status;
         }
     }
 }
