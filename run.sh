@@ -37,6 +37,11 @@ sqlserver() {
   sleep 2
 }
 
+# The program as built, laid out in $out/$1; what it changed there (Web.config) stays.
+layout() {
+  mkdir -p "$out/$1" && cp -ru "$out/net48/." "$out/$1/" && cd "$out/$1"
+}
+
 dotnet build All.slnx -nologo -v q
 case "${1:-}" in
   test)
@@ -45,10 +50,10 @@ case "${1:-}" in
     dotnet test All.slnx --no-build -nologo
     ;;
   start)
-    # The program as built, ready to create or upgrade a database on the stand-in (pick 默认实例).
-    cd "$out/net48"
-    # The default data folder (C:\MiroTix\, as Mono names it) and the web app's bin folder, so that
-    # Web.config is filled.
+    # The program ready to create or upgrade a database on the stand-in (pick 默认实例), with the
+    # default data folder (C:\MiroTix\, as Mono names it) and the web app's bin folder beside it,
+    # so that Web.config is filled.
+    layout app
     mkdir -p 'C:\MiroTix\' bin
     sqlserver "$out/SqlServerData"
     display
@@ -56,11 +61,9 @@ case "${1:-}" in
     ;;
   start-pg)
     # The program with PGSql beside it and the web app's config.php stand-in in ..\ThinkPHP.
-    rm -rf "$out/pg/app" && mkdir -p "$out/pg"
-    cp -r "$out/net48" "$out/pg/app" && cp -r 001_MiroTix/src/PGSql "$out/pg/app/"
-    cp -r stubs/ThinkPHP "$out/pg/"
+    layout pg/app
+    cp -ru "$root/001_MiroTix/src/PGSql" . && cp -ru "$root/stubs/ThinkPHP" ..
     postgres "$out/pg/server"
-    cd "$out/pg/app"
     display
     mono MiroTix.exe "${@:2}"
     ;;

@@ -98,8 +98,10 @@ Public NotInheritable Class Setup
         Click("OK")
     End Sub
 
-    ''' <summary>Picks 默认实例, (Local) with sa, and presses 创建或升级.</summary>
-    Public Sub CreateOrUpgrade()
+    ''' <summary>Starts the program, then picks 默认实例, (Local) with sa, and presses 创建或升级.</summary>
+    Public Sub CreateOrUpgrade(ParamArray args() As String)
+        Start(args)
+        DismissServerPrompt()
         Click("默认实例")
         Click("创建或升级")
     End Sub

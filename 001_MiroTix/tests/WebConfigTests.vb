@@ -7,8 +7,6 @@ Public Class WebConfigTests
         Using setup As New Setup("Shop")
             Directory.CreateDirectory(Path.Combine(setup.App, "bin"))
             setup.StartSqlServer()
-            setup.Start()
-            setup.DismissServerPrompt()
             setup.CreateOrUpgrade()
             Assert.Equal(0, setup.ExitCode())
             Dim config = setup.Read("Web.config")
