@@ -83,10 +83,6 @@ Public NotInheritable Class Setup
         Return Nothing
     End Function
 
-    Public Function Shows(text As String) As Boolean
-        Return Windows().ContainsValue(text)
-    End Function
-
     Public Sub Click(text As String)
         Run("xdotool mousemove --window " & WaitFor(text) & " 5 5 click 1")
         Threading.Thread.Sleep(500)
