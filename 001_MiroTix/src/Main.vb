@@ -49,10 +49,7 @@ Public Class Main
                     Else
                         DataPath.Text = "C:\MiroTix"
                     End If
-                    ' This leaves Main_Load entirely, so on a machine whose D: drive is a CD-ROM,
-                    ' CreateCF.txt, the server list and the automatic first attempt are all
-                    ' skipped.
-                    Exit Sub
+                    Exit For
                 End If
             Next
         End If
@@ -516,7 +513,7 @@ Public Class Main
         Dim dirSecurity As New System.Security.AccessControl.DirectorySecurity
         My.Computer.FileSystem.CreateDirectory(Str_Path)
         dirSecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Str_User, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ContainerInherit, System.Security.AccessControl.PropagationFlags.InheritOnly, System.Security.AccessControl.AccessControlType.Allow))
-        dirSecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Str_User, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.None, System.Security.AccessControl.PropagationFlags.InheritOnly, System.Security.AccessControl.AccessControlType.Allow))
+        dirSecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Str_User, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.None, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
         dirSecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(Str_User, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.InheritOnly, System.Security.AccessControl.AccessControlType.Allow))
         IO.Directory.SetAccessControl(Str_Path, dirSecurity)
     End Sub
