@@ -17,72 +17,72 @@ namespace ___zalroto
         /// directly. The resulting handle is written back through the ref argument.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_Login")]
-        public static extern int Login(string p0, string p1, byte[] p2, ref UInt32 p3, int p4);
+        public static extern int Login(string p0, string p1, byte[] p2, ref UInt32 handle, int p4);
 
         /// <summary>
         /// Extended sign-in. It returns the handle through the ref argument just as Login does.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_LoginEx")]
-        private static extern int LoginEx(string p0, string p1, UInt32 p2, string p3, byte[] p4, ref UInt32 p5, int p6);
+        private static extern int LoginEx(string p0, string p1, UInt32 p2, string p3, byte[] p4, ref UInt32 handle, int p6);
 
         /// <summary>
         /// Releases the session tied to the handle.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_Logout")]
-        private static extern int Logout(UInt32 p0);
+        private static extern int Logout(UInt32 handle);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_ConvertFeature")]
-        private static extern int ConvertFeature(UInt32 p0, UInt32 p1, UInt32 p2, UInt32 p3, UInt32 p4, UInt32 p5, ref UInt32 p6);
+        private static extern int ConvertFeature(UInt32 handle, UInt32 p1, UInt32 p2, UInt32 p3, UInt32 p4, UInt32 p5, ref UInt32 p6);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_ReadFeature")]
-        private static extern int ReadFeature(UInt32 p0, UInt32 p1, ref UInt32 p2);
+        private static extern int ReadFeature(UInt32 handle, UInt32 p1, ref UInt32 p2);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_WriteFeature")]
-        private static extern int WriteFeature(UInt32 p0, UInt32 p1, UInt32 p2);
+        private static extern int WriteFeature(UInt32 handle, UInt32 p1, UInt32 p2);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_EncryptFeature")]
-        private static extern int EncryptFeature(UInt32 p0, UInt32 p1, byte[] p2, byte[] p3, UInt32 p4);
+        private static extern int EncryptFeature(UInt32 handle, UInt32 p1, byte[] p2, byte[] p3, UInt32 p4);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_DecryptFeature")]
-        private static extern int DecryptFeature(UInt32 p0, UInt32 p1, byte[] p2, byte[] p3, UInt32 p4);
+        private static extern int DecryptFeature(UInt32 handle, UInt32 p1, byte[] p2, byte[] p3, UInt32 p4);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_QueryFeature")]
-        private static extern int QueryFeature(UInt32 p0, UInt32 p1, ref UInt32 p2);
+        private static extern int QueryFeature(UInt32 handle, UInt32 p1, ref UInt32 p2);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_ReleaseFeature")]
-        private static extern int ReleaseFeature(UInt32 p0, UInt32 p1, ref UInt32 p2);
+        private static extern int ReleaseFeature(UInt32 handle, UInt32 p1, ref UInt32 p2);
 
         /// <summary>
         /// The FileRecord layout must match the native structure under 64-bit packing as well.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetFeatureInfo")]
-        private static extern int GetFeatureInfo(UInt32 p0, UInt32 p1, ref FileRecord p2);
+        private static extern int GetFeatureInfo(UInt32 handle, UInt32 p1, ref FileRecord p2);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetDataItemNum")]
-        private static extern int GetDataItemNum(UInt32 p0, ref UInt32 p1);
+        private static extern int GetDataItemNum(UInt32 handle, ref UInt32 p1);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetDataItemName")]
-        private static extern int GetDataItemName(UInt32 p0, UInt32 p1, byte[] p2, ref UInt32 p3);
+        private static extern int GetDataItemName(UInt32 handle, UInt32 p1, byte[] p2, ref UInt32 p3);
 
         /// <summary>
         /// The caller allocates the byte buffer, and the ref length carries a value back from the
         /// native side.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetDataItem")]
-        private static extern int GetDataItem(UInt32 p0, string p1, byte[] p2, ref UInt32 p3);
+        private static extern int GetDataItem(UInt32 handle, string p1, byte[] p2, ref UInt32 p3);
 
         /// <summary>
         /// The final argument gives how many bytes of the array are stored, so it must be no larger
         /// than the array.
         /// </summary>
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_SetDataItem")]
-        private static extern int SetDataItem(UInt32 p0, string p1, byte[] p2, UInt32 p3);
+        private static extern int SetDataItem(UInt32 handle, string p1, byte[] p2, UInt32 p3);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_RemoveDataItem")]
-        private static extern int RemoveDataItem(UInt32 p0, string p1);
+        private static extern int RemoveDataItem(UInt32 handle, string p1);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetSessionInfo")]
-        private static extern int GetSessionInfo(UInt32 p0, UInt32 p1, byte[] p2, ref UInt32 p3);
+        private static extern int GetSessionInfo(UInt32 handle, UInt32 p1, byte[] p2, ref UInt32 p3);
 
         [DllImport(NativeLibraryNameX64, EntryPoint = "Bit_GetRequestInfo")]
         private static extern int GetRequestInfo(string p0, byte[] p1, UInt32 p2, byte[] p3, ref UInt32 p4);
