@@ -5,7 +5,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 Public Class Main
-    Dim ages As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
+    Dim Args As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
     Dim Cn As New SqlConnection
     Dim Da As New SqlDataAdapter
     Dim Cmd As New SqlCommand
@@ -17,11 +17,11 @@ Public Class Main
     Dim SQL As String
     Dim CX As String
     Private Sub Main_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ages = My.Application.CommandLineArgs
+        Args = My.Application.CommandLineArgs
         ' PostgreSQL is chosen by a third argument of "2" or by a PGSql folder beside the program.
         ' It falls back to SQL Server when the web app's config.php mentions sqlsrv. That file is
         ' read only in this branch, and the read throws if it is missing.
-        If (ages.Count = 3 AndAlso ages(2) = "2") OrElse Directory.Exists(My.Application.Info.DirectoryPath & "\PGSql") Then   '2为PG库,否则为MS
+        If (Args.Count = 3 AndAlso Args(2) = "2") OrElse Directory.Exists(My.Application.Info.DirectoryPath & "\PGSql") Then   '2为PG库,否则为MS
             DBT = 2
             If File.ReadAllText(Directory.GetParent(My.Application.Info.DirectoryPath).FullName & "\ThinkPHP\kbwebapp\index\config.php").IndexOf("sqlsrv") > -1 Then
                 DBT = 1
@@ -93,7 +93,7 @@ Public Class Main
     End Sub
     Private Sub JumpButton_Click(sender As Object, e As EventArgs) Handles JumpButton.Click
         '变更文件夹下WEB配置
-        If ages.Count = 0 Then
+        If Args.Count = 0 Then
             ' Skip fills the placeholders with the fixed local instance and account, and takes
             ' only the database name and folder from the form.
             CX = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & "\Web.config", System.Text.Encoding.Default)
@@ -188,11 +188,11 @@ Public Class Main
             DBCount = Ds.Tables(0).Rows.Count
             Dim myDir = IO.Directory.GetParent(Application.StartupPath).FullName
             Dim myPath = myDir & "\path.exe"
-            If ages.Count >= 2 AndAlso System.IO.File.Exists(myPath) Then
+            If Args.Count >= 2 AndAlso System.IO.File.Exists(myPath) Then
                 ' path.exe receives a single quoted argument of pipe-separated fields: first arg,
                 ' second arg, server, port 1433, database, user, password. It is started without
                 ' waiting.
-                System.Diagnostics.Process.Start(myPath, """" & ages(0) & "|" & ages(1) & "|" & SERVERIP.Text & "|1433|" &
+                System.Diagnostics.Process.Start(myPath, """" & Args(0) & "|" & Args(1) & "|" & SERVERIP.Text & "|1433|" &
                                                  DataName.Text & "|" & Username.Text & "|" & Password.Text & """")
             End If
             ' No matching database means a full create followed by upgrades. An existing one only
@@ -252,7 +252,7 @@ Public Class Main
             ' Web.config is rewritten only when the program was started without arguments and a
             ' bin folder sits beside it. Once the #100x tokens are replaced, later calls find
             ' nothing left to replace.
-            If ages.Count = 0 AndAlso System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\bin") Then
+            If Args.Count = 0 AndAlso System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\bin") Then
                 '变更文件夹下WEB配置
                 CX = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & "\Web.config", System.Text.Encoding.Default)
                 CX = Replace(CX, "#1001", SERVERIP.Text)
@@ -302,7 +302,7 @@ Public Class Main
         '连接库
         Try
             Cn.Open()
-            If ages.Count = 0 AndAlso System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\bin") Then
+            If Args.Count = 0 AndAlso System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\bin") Then
                 '变更文件夹下WEB配置
                 CX = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & "\Web.config", System.Text.Encoding.Default)
                 CX = Replace(CX, "#1001", SERVERIP.Text)
@@ -364,7 +364,7 @@ Public Class Main
             ' Exactly two arguments are needed to store the tools folder in SYS_BASIS. A first
             ' argument of "C:\App\" arrives as C:\App" after Windows argument parsing, so trimming
             ' the quote gives C:\App\Tools.
-            If ages.Count = 2 Then
+            If Args.Count = 2 Then
                 Try
                     State.Text = "正在更新配置1,请稍后..."
                     State.Refresh()
@@ -377,7 +377,7 @@ Public Class Main
                     Cmd = Cn.CreateCommand
                     Cmd.CommandTimeout = 600
                     Cmd.CommandText = "UPDATE SYS_BASIS SET TITLE=@title WHERE ID = 5;"
-                    Cmd.Parameters.AddWithValue("@title", ages(0).ToString.TrimEnd("""") & "\Tools")
+                    Cmd.Parameters.AddWithValue("@title", Args(0).TrimEnd("""") & "\Tools")
                     Cmd.ExecuteNonQuery()
                 Catch a As Exception
                     MsgBox(a.Message, MsgBoxStyle.Exclamation, "提示！")
@@ -436,8 +436,8 @@ Public Class Main
             End Using
             Dim myDir = IO.Directory.GetParent(Application.StartupPath).FullName
             Dim myPath = myDir & "\path.exe"
-            If ages.Count >= 2 AndAlso System.IO.File.Exists(myPath) Then
-                System.Diagnostics.Process.Start(myPath, """" & ages(0) & "|" & ages(1) & "|" & SERVERIP.Text & "|5432|" &
+            If Args.Count >= 2 AndAlso System.IO.File.Exists(myPath) Then
+                System.Diagnostics.Process.Start(myPath, """" & Args(0) & "|" & Args(1) & "|" & SERVERIP.Text & "|5432|" &
                                              DataName.Text & "|" & Username.Text & "|" & Password.Text & """")
             End If
             System.Threading.Thread.Sleep(2000)
