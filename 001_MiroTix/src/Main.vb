@@ -397,7 +397,7 @@ Public Class Main
     Private Sub ExecPGCreate(ByVal T As Integer)
         ' 构建 PostgreSQL 连接字符串
         Dim connectionString As String = "Host=" & SERVERIP.Text & ";Username=" & Username.Text & ";Password=" & Password.Text & ";Port=5432"
-        Dim Flog As Boolean
+        Dim KeepOpen As Boolean
         Try
             Using connection As New Npgsql.NpgsqlConnection(connectionString)
                 Try
@@ -424,8 +424,8 @@ Public Class Main
                     Else
                         MessageBox.Show(ex.Message, "提示！", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
-                    ' Exit Sub still runs the outer Finally, where Flog keeps End from running.
-                    Flog = True
+                    ' Exit Sub still runs the outer Finally, where KeepOpen keeps End from running.
+                    KeepOpen = True
                     Exit Sub
                 Finally
                     ' 关闭连接
@@ -470,9 +470,9 @@ Public Class Main
             MessageBox.Show(ex.Message, "错误", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             ' The process ends here on every path except a failed first connection or database
-            ' creation, which sets Flog so the form stays open for another try. A failure while
+            ' creation, which sets KeepOpen so the form stays open for another try. A failure while
             ' running the scripts shows its message and still ends the process.
-            If Flog = False Then
+            If KeepOpen = False Then
                 End
             End If
         End Try
